@@ -131,6 +131,8 @@ Public Class Form2
     End Sub
 
     Private Sub 終了ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 終了ToolStripMenuItem.Click
+        ' The icon is hidden before the exit, or under Mono the process may not end.
+        NotifyIcon1.Visible = False
         Application.Exit()
     End Sub
 
@@ -163,7 +165,8 @@ Public Class Form2
                     Case 1
                         ShtDwn()
                 End Select
-                Application.Exit()
+                ' The exit runs on the form's own thread, where it also ends ShowDialog in Main.
+                Invoke(New MethodInvoker(AddressOf 終了ToolStripMenuItem.PerformClick))
             End If
         Catch ex As Exception
 
