@@ -1,0 +1,279 @@
+' Each test runs Form2 as Main does, with SetDir in a temp folder and the mail going to an SMTP
+' listener on localhost (its port is in app.config).
+Public Class JobTests
+    Private Shared ReadOnly Listener As New TcpListener(Net.IPAddress.Loopback, 2525)
+    ' Each mail as {subject, body}.
+    Private Shared ReadOnly Mails As New List(Of String())
+
+    Shared Sub New()
+        Listener.Start()
+        Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Public Sub New()
+        SyncLock Mails
+            Mails.Clear()
+        End SyncLock
+        SetDir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        PrName = Nothing
+        SpServer = "localhost"
+        FromAdress = "a@localhost"
+        ToAdress = "b@localhost"
+        SetA = 100
+        SetB = 3
+        SetC = 0
+    End Sub
+
+    <Fact>
+    Public Sub IdleTotalCpuSendsOneMail()
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           fm.Show()
+                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                           Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
+                           Assert.False(fm.設定ToolStripMenuItem.Enabled)
+                           Assert.True(PumpUntil(Function() MailCount() > 0, 10))
+                           PumpUntil(Function() False, 1.5)
+                           Assert.Matches("^Cpu:\d+ %$", fm.NotifyIcon1.Text)
+                           Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
+                           Assert.True(fm.設定ToolStripMenuItem.Enabled)
+                       End Using
+                   End Sub)
+        Assert.Equal(1, Mails.Count)
+        Assert.Equal("CoreZero", Mails(0)(0))
+        Assert.EndsWith("Cpuが休止しました。", Mails(0)(1))
+    End Sub
+
+    <Fact>
+    Public Sub LoadAboveThresholdSendsNoMail()
+        SetA = 1
+        Dim busy = True
+        For i = 1 To Environment.ProcessorCount
+            Dim t As New Thread(Sub()
+                                    Do While busy
+                                    Loop
+                                End Sub) With {.IsBackground = True}
+            t.Start()
+        Next
+        Try
+            OnUiThread(Sub()
+                           Using fm As New Form2
+                               fm.Show()
+                               fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                               PumpUntil(Function() False, 6)
+                               Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
+                           End Using
+                       End Sub)
+        Finally
+            busy = False
+        End Try
+        Assert.Equal(0, MailCount())
+    End Sub
+
+    <Fact>
+    Public Sub StopWatchingBeforeCountdownSendsNoMail()
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           fm.Show()
+                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                           PumpUntil(Function() False, 1.5)
+                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                           Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
+                           Assert.True(fm.設定ToolStripMenuItem.Enabled)
+                           PumpUntil(Function() False, 4)
+                       End Using
+                   End Sub)
+        Assert.Equal(0, MailCount())
+    End Sub
+
+    <Fact>
+    Public Sub WatchedProgramEndSendsMailAndEndsDialog()
+        Directory.CreateDirectory(SetDir)
+        PrName = Path.Combine(SetDir, "short.sh")
+        File.WriteAllText(PrName, "#!/bin/sh" & vbLf & "sleep 1" & vbLf)
+        Process.Start("chmod", "+x " & PrName).WaitForExit()
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           Dim closedOn As Thread = Nothing
+                           AddHandler fm.FormClosing, Sub() closedOn = Thread.CurrentThread
+                           AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.アイドリング監視ToolStripMenuItem.PerformClick))
+                           fm.ShowDialog()
+                           ' Under Mono, only an exit on the form's own thread ends ShowDialog in Main.
+                           Assert.Same(Thread.CurrentThread, closedOn)
+                           Assert.False(fm.NotifyIcon1.Visible)
+                       End Using
+                   End Sub)
+        Assert.Equal(1, Mails.Count)
+        Assert.EndsWith("が終了しました。", Mails(0)(1))
+    End Sub
+
+    <Fact>
+    Public Sub PowerOffCallsExitWindowsEx()
+        SetC = 1
+        Dim record = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Environment.SetEnvironmentVariable("USER32_STUB_LOG", record)
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           fm.Show()
+                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                           Assert.True(PumpUntil(Function() File.Exists(record), 10))
+                           PumpUntil(Function() False, 1)
+                       End Using
+                   End Sub)
+        Assert.Equal("ExitWindowsEx uFlags=12 dwReason=0", File.ReadAllText(record).Trim())
+        Assert.Equal(0, MailCount())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsFileRoundTripAndShortFile()
+        SpServer = "smtp.localhost"
+        FromAdress = "監視係@localhost"
+        SetA = 7
+        SetB = 9
+        SetC = 1
+        SaveData()
+        SpServer = "" : FromAdress = "" : ToAdress = "" : SetA = 0 : SetB = 0 : SetC = 0
+        LoadData()
+        Assert.Equal({"smtp.localhost", "監視係@localhost", "b@localhost"}, {SpServer, FromAdress, ToAdress})
+        Assert.Equal({7, 9, 1}, {SetA, SetB, SetC})
+
+        ' Four fields only: SetB and SetC keep the values read before.
+        Dim bs = Enc.GetBytes("s2" & vbTab & "f2" & vbTab & "t2" & vbTab & "5")
+        For i = 0 To bs.Length - 1
+            bs(i) = bs(i) Xor &HFF
+        Next
+        File.WriteAllBytes(Path.Combine(SetDir, "Set.dat"), bs)
+        LoadData()
+        Assert.Equal({"s2", "f2", "t2"}, {SpServer, FromAdress, ToAdress})
+        Assert.Equal({5, 9, 1}, {SetA, SetB, SetC})
+    End Sub
+
+    <Fact>
+    Public Sub SettingsDialogSavesOrCancels()
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           fm.Show()
+                           UseSettings(fm, Sub(dlg)
+                                               dlg.SpServerTextBox.Text = "mail.localhost"
+                                               dlg.FromAdressTextBox.Text = "x@localhost"
+                                               dlg.ToAdressTextBox.Text = "y@localhost"
+                                               dlg.SetATextBox.Text = "20"
+                                               dlg.SetBTextBox.Text = "5"
+                                               dlg.PowerOffRadioButton.Checked = True
+                                               dlg.OK_Button.PerformClick()
+                                           End Sub)
+                           Assert.Equal(5000, fm.Timer2.Interval)
+                           Dim entered = {SpServer, FromAdress, ToAdress, SetA, SetB, SetC}
+                           Assert.Equal({"mail.localhost", "x@localhost", "y@localhost", 20, 5, 1}, entered)
+                           SpServer = "" : SetA = 0 : SetC = 0
+                           LoadData()
+                           Assert.Equal(entered, {SpServer, FromAdress, ToAdress, SetA, SetB, SetC})
+
+                           UseSettings(fm, Sub(dlg)
+                                               dlg.SetATextBox.Text = ""
+                                               dlg.OK_Button.PerformClick()
+                                           End Sub)
+                           Assert.Equal(1, SetA)
+
+                           UseSettings(fm, Sub(dlg)
+                                               dlg.SpServerTextBox.Text = "other.localhost"
+                                               dlg.SetBTextBox.Text = "60"
+                                               dlg.MailRadioButton.Checked = True
+                                               dlg.Cancel_Button.PerformClick()
+                                           End Sub)
+                           Assert.Equal({"mail.localhost", 1, 5, 1}, {SpServer, SetA, SetB, SetC})
+                           LoadData()
+                           Assert.Equal({"mail.localhost", 5, 1}, {SpServer, SetB, SetC})
+                       End Using
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExitItemEndsDialogAndHidesIcon()
+        OnUiThread(Sub()
+                       Using fm As New Form2
+                           AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.終了ToolStripMenuItem.PerformClick))
+                           fm.ShowDialog()
+                           Assert.False(fm.NotifyIcon1.Visible)
+                       End Using
+                   End Sub)
+    End Sub
+
+    ' Answers the dialog that the 設定 item opens; returns once it has closed.
+    Private Shared Sub UseSettings(ByVal fm As Form2, ByVal answer As Action(Of Form1))
+        Dim tm As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler tm.Tick, Sub()
+                                Dim dlg = Application.OpenForms.OfType(Of Form1).FirstOrDefault()
+                                If dlg IsNot Nothing AndAlso dlg.Visible Then
+                                    tm.Stop()
+                                    answer(dlg)
+                                End If
+                            End Sub
+        tm.Start()
+        fm.設定ToolStripMenuItem.PerformClick()
+        tm.Dispose()
+    End Sub
+
+    ' A thread of its own for each test's forms, as Main has; a form that never closes fails.
+    Private Shared Sub OnUiThread(ByVal steps As Action)
+        Dim failure As Exception = Nothing
+        Dim t As New Thread(Sub()
+                                Try
+                                    steps()
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        Assert.True(t.Join(20000), "the form did not close")
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    Private Shared Function PumpUntil(ByVal done As Func(Of Boolean), ByVal seconds As Double) As Boolean
+        Dim limit = Date.Now.AddSeconds(seconds)
+        Do Until done() OrElse Date.Now > limit
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+        Return done()
+    End Function
+
+    Private Shared Function MailCount() As Integer
+        SyncLock Mails
+            Return Mails.Count
+        End SyncLock
+    End Function
+
+    ' A plain SMTP listener: it takes every mail, keeping its subject and its base64 body decoded.
+    Private Shared Sub Serve()
+        Do
+            Using client = Listener.AcceptTcpClient()
+                Dim reader As New StreamReader(client.GetStream(), Encoding.ASCII)
+                Dim writer As New StreamWriter(client.GetStream(), Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbCrLf}
+                writer.WriteLine("220 localhost")
+                Dim line = reader.ReadLine()
+                Do While line IsNot Nothing AndAlso Not line.StartsWith("QUIT")
+                    If line.StartsWith("DATA") Then
+                        writer.WriteLine("354 go on")
+                        Dim data As New StringBuilder
+                        line = reader.ReadLine()
+                        Do Until line = "."
+                            data.Append(line & vbCrLf)
+                            line = reader.ReadLine()
+                        Loop
+                        Dim parts = data.ToString().Split({vbCrLf & vbCrLf}, 2, StringSplitOptions.None)
+                        Dim subject = Text.RegularExpressions.Regex.Match(parts(0), "^Subject: (.*)$", Text.RegularExpressions.RegexOptions.Multiline).Groups(1).Value.Trim()
+                        SyncLock Mails
+                            Mails.Add({subject, Encoding.UTF8.GetString(Convert.FromBase64String(parts(1)))})
+                        End SyncLock
+                    End If
+                    writer.WriteLine("250 OK")
+                    line = reader.ReadLine()
+                Loop
+                writer.WriteLine("221 bye")
+            End Using
+        Loop
+    End Sub
+End Class
