@@ -27,19 +27,18 @@ Public Class JobTests
 
     <Fact>
     Public Sub IdleTotalCpuSendsOneMail()
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           fm.Show()
-                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
-                           Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
-                           Assert.False(fm.設定ToolStripMenuItem.Enabled)
-                           Assert.True(PumpUntil(Function() MailCount() > 0, 10))
-                           PumpUntil(Function() False, 1.5)
-                           Assert.Matches("^Cpu:\d+ %$", fm.NotifyIcon1.Text)
-                           Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
-                           Assert.True(fm.設定ToolStripMenuItem.Enabled)
-                       End Using
-                   End Sub)
+        OnUiThread(
+            Sub()
+                Using fm = Watching()
+                    Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
+                    Assert.False(fm.設定ToolStripMenuItem.Enabled)
+                    Assert.True(PumpUntil(Function() MailCount() > 0, 10))
+                    PumpUntil(Function() False, 1.5)
+                    Assert.Matches("^Cpu:\d+ %$", fm.NotifyIcon1.Text)
+                    Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
+                    Assert.True(fm.設定ToolStripMenuItem.Enabled)
+                End Using
+            End Sub)
         Assert.Equal(1, Mails.Count)
         Assert.Equal("CoreZero", Mails(0)(0))
         Assert.EndsWith("Cpuが休止しました。", Mails(0)(1))
@@ -50,21 +49,21 @@ Public Class JobTests
         SetA = 1
         Dim busy = True
         For i = 1 To Environment.ProcessorCount
-            Dim t As New Thread(Sub()
-                                    Do While busy
-                                    Loop
-                                End Sub) With {.IsBackground = True}
+            Dim t As New Thread(
+                Sub()
+                    Do While busy
+                    Loop
+                End Sub) With {.IsBackground = True}
             t.Start()
         Next
         Try
-            OnUiThread(Sub()
-                           Using fm As New Form2
-                               fm.Show()
-                               fm.アイドリング監視ToolStripMenuItem.PerformClick()
-                               PumpUntil(Function() False, 6)
-                               Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
-                           End Using
-                       End Sub)
+            OnUiThread(
+                Sub()
+                    Using fm = Watching()
+                        PumpUntil(Function() False, 6)
+                        Assert.Equal("監視を中止する", fm.アイドリング監視ToolStripMenuItem.Text)
+                    End Using
+                End Sub)
         Finally
             busy = False
         End Try
@@ -73,17 +72,16 @@ Public Class JobTests
 
     <Fact>
     Public Sub StopWatchingBeforeCountdownSendsNoMail()
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           fm.Show()
-                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
-                           PumpUntil(Function() False, 1.5)
-                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
-                           Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
-                           Assert.True(fm.設定ToolStripMenuItem.Enabled)
-                           PumpUntil(Function() False, 4)
-                       End Using
-                   End Sub)
+        OnUiThread(
+            Sub()
+                Using fm = Watching()
+                    PumpUntil(Function() False, 1.5)
+                    fm.アイドリング監視ToolStripMenuItem.PerformClick()
+                    Assert.Equal("アイドリング監視", fm.アイドリング監視ToolStripMenuItem.Text)
+                    Assert.True(fm.設定ToolStripMenuItem.Enabled)
+                    PumpUntil(Function() False, 4)
+                End Using
+            End Sub)
         Assert.Equal(0, MailCount())
     End Sub
 
@@ -93,17 +91,18 @@ Public Class JobTests
         PrName = Path.Combine(SetDir, "short.sh")
         File.WriteAllText(PrName, "#!/bin/sh" & vbLf & "sleep 1" & vbLf)
         Process.Start("chmod", "+x " & PrName).WaitForExit()
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           Dim closedOn As Thread = Nothing
-                           AddHandler fm.FormClosing, Sub() closedOn = Thread.CurrentThread
-                           AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.アイドリング監視ToolStripMenuItem.PerformClick))
-                           fm.ShowDialog()
-                           ' Under Mono, only an exit on the form's own thread ends ShowDialog in Main.
-                           Assert.Same(Thread.CurrentThread, closedOn)
-                           Assert.False(fm.NotifyIcon1.Visible)
-                       End Using
-                   End Sub)
+        OnUiThread(
+            Sub()
+                Using fm As New Form2
+                    Dim closedOn As Thread = Nothing
+                    AddHandler fm.FormClosing, Sub() closedOn = Thread.CurrentThread
+                    AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.アイドリング監視ToolStripMenuItem.PerformClick))
+                    fm.ShowDialog()
+                    ' Under Mono, only an exit on the form's own thread ends ShowDialog in Main.
+                    Assert.Same(Thread.CurrentThread, closedOn)
+                    Assert.False(fm.NotifyIcon1.Visible)
+                End Using
+            End Sub)
         Assert.Equal(1, Mails.Count)
         Assert.EndsWith("が終了しました。", Mails(0)(1))
     End Sub
@@ -113,14 +112,13 @@ Public Class JobTests
         SetC = 1
         Dim record = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Environment.SetEnvironmentVariable("USER32_STUB_LOG", record)
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           fm.Show()
-                           fm.アイドリング監視ToolStripMenuItem.PerformClick()
-                           Assert.True(PumpUntil(Function() File.Exists(record), 10))
-                           PumpUntil(Function() False, 1)
-                       End Using
-                   End Sub)
+        OnUiThread(
+            Sub()
+                Using fm = Watching()
+                    Assert.True(PumpUntil(Function() File.Exists(record), 10))
+                    PumpUntil(Function() False, 1)
+                End Using
+            End Sub)
         Assert.Equal("ExitWindowsEx uFlags=12 dwReason=0", File.ReadAllText(record).Trim())
         Assert.Equal(0, MailCount())
     End Sub
@@ -151,54 +149,64 @@ Public Class JobTests
 
     <Fact>
     Public Sub SettingsDialogSavesOrCancels()
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           fm.Show()
-                           UseSettings(fm, Sub(dlg)
-                                               dlg.SpServerTextBox.Text = "mail.localhost"
-                                               dlg.FromAdressTextBox.Text = "x@localhost"
-                                               dlg.ToAdressTextBox.Text = "y@localhost"
-                                               dlg.SetATextBox.Text = "20"
-                                               dlg.SetBTextBox.Text = "5"
-                                               dlg.PowerOffRadioButton.Checked = True
-                                               dlg.OK_Button.PerformClick()
-                                           End Sub)
-                           Assert.Equal(5000, fm.Timer2.Interval)
-                           Dim entered = {SpServer, FromAdress, ToAdress, SetA, SetB, SetC}
-                           Assert.Equal({"mail.localhost", "x@localhost", "y@localhost", 20, 5, 1}, entered)
-                           SpServer = "" : SetA = 0 : SetC = 0
-                           LoadData()
-                           Assert.Equal(entered, {SpServer, FromAdress, ToAdress, SetA, SetB, SetC})
+        OnUiThread(
+            Sub()
+                Using fm As New Form2
+                    fm.Show()
+                    UseSettings(fm, Sub(dlg)
+                                        dlg.SpServerTextBox.Text = "mail.localhost"
+                                        dlg.FromAdressTextBox.Text = "x@localhost"
+                                        dlg.ToAdressTextBox.Text = "y@localhost"
+                                        dlg.SetATextBox.Text = "20"
+                                        dlg.SetBTextBox.Text = "5"
+                                        dlg.PowerOffRadioButton.Checked = True
+                                        dlg.OK_Button.PerformClick()
+                                    End Sub)
+                    Assert.Equal(5000, fm.Timer2.Interval)
+                    Dim entered = {SpServer, FromAdress, ToAdress, SetA, SetB, SetC}
+                    Assert.Equal({"mail.localhost", "x@localhost", "y@localhost", 20, 5, 1}, entered)
+                    SpServer = "" : SetA = 0 : SetC = 0
+                    LoadData()
+                    Assert.Equal(entered, {SpServer, FromAdress, ToAdress, SetA, SetB, SetC})
 
-                           UseSettings(fm, Sub(dlg)
-                                               dlg.SetATextBox.Text = ""
-                                               dlg.OK_Button.PerformClick()
-                                           End Sub)
-                           Assert.Equal(1, SetA)
+                    UseSettings(fm, Sub(dlg)
+                                        dlg.SetATextBox.Text = ""
+                                        dlg.OK_Button.PerformClick()
+                                    End Sub)
+                    Assert.Equal(1, SetA)
 
-                           UseSettings(fm, Sub(dlg)
-                                               dlg.SpServerTextBox.Text = "other.localhost"
-                                               dlg.SetBTextBox.Text = "60"
-                                               dlg.MailRadioButton.Checked = True
-                                               dlg.Cancel_Button.PerformClick()
-                                           End Sub)
-                           Assert.Equal({"mail.localhost", 1, 5, 1}, {SpServer, SetA, SetB, SetC})
-                           LoadData()
-                           Assert.Equal({"mail.localhost", 5, 1}, {SpServer, SetB, SetC})
-                       End Using
-                   End Sub)
+                    UseSettings(fm, Sub(dlg)
+                                        dlg.SpServerTextBox.Text = "other.localhost"
+                                        dlg.SetBTextBox.Text = "60"
+                                        dlg.MailRadioButton.Checked = True
+                                        dlg.Cancel_Button.PerformClick()
+                                    End Sub)
+                    Assert.Equal({"mail.localhost", 1, 5, 1}, {SpServer, SetA, SetB, SetC})
+                    LoadData()
+                    Assert.Equal({"mail.localhost", 5, 1}, {SpServer, SetB, SetC})
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ExitItemEndsDialogAndHidesIcon()
-        OnUiThread(Sub()
-                       Using fm As New Form2
-                           AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.終了ToolStripMenuItem.PerformClick))
-                           fm.ShowDialog()
-                           Assert.False(fm.NotifyIcon1.Visible)
-                       End Using
-                   End Sub)
+        OnUiThread(
+            Sub()
+                Using fm As New Form2
+                    AddHandler fm.Shown, Sub() fm.BeginInvoke(New MethodInvoker(AddressOf fm.終了ToolStripMenuItem.PerformClick))
+                    fm.ShowDialog()
+                    Assert.False(fm.NotifyIcon1.Visible)
+                End Using
+            End Sub)
     End Sub
+
+    ' Form2 shown, with watching turned on from its menu.
+    Private Shared Function Watching() As Form2
+        Dim fm As New Form2
+        fm.Show()
+        fm.アイドリング監視ToolStripMenuItem.PerformClick()
+        Return fm
+    End Function
 
     ' Answers the dialog that the 設定 item opens; returns once it has closed.
     Private Shared Sub UseSettings(ByVal fm As Form2, ByVal answer As Action(Of Form1))
