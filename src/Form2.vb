@@ -94,7 +94,10 @@ Public Class Form2
                 .Enabled = False
             End With
         Catch ex As Exception
-
+            ' A program that cannot be started leaves nothing to watch, so the error is shown and
+            ' CoreZero ends, once ShowDialog in Main is running.
+            MessageBox.Show(ex.Message, "CoreZero")
+            BeginInvoke(New MethodInvoker(AddressOf 終了ToolStripMenuItem.PerformClick))
         End Try
     End Sub
 

@@ -105,6 +105,15 @@ Public Class JobTests
             End Sub)
         Assert.Equal(1, Mails.Count)
         Assert.EndsWith("が終了しました。", Mails(0)(1))
+
+        ' A program that cannot be started is reported, and the dialog ends.
+        PrName = Path.Combine(SetDir, "none.sh")
+        OnUiThread(
+            Sub()
+                Using fm As New Form2
+                    Assert.Equal("CoreZero", MessageShown(Sub() fm.ShowDialog()))
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
@@ -222,6 +231,20 @@ Public Class JobTests
         fm.設定ToolStripMenuItem.PerformClick()
         tm.Dispose()
     End Sub
+
+    ' Runs steps, closing the message box that they show; returns its title, or Nothing if none showed.
+    Private Shared Function MessageShown(ByVal steps As Action) As String
+        Dim title As String = Nothing
+        Using tm As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler tm.Tick, Sub()
+                                    Dim box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                                    If box IsNot Nothing Then title = box.Text : box.Close()
+                                End Sub
+            tm.Start()
+            steps()
+        End Using
+        Return title
+    End Function
 
     ' A thread of its own for each test's forms, as Main has; a form that never closes fails.
     Private Shared Sub OnUiThread(ByVal steps As Action)
