@@ -83,7 +83,7 @@ Module Main
             fs.Write(bs, 0, bs.Length)
             fs.Close()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "CoreZero")
         End Try
     End Sub
 

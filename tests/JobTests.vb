@@ -154,6 +154,10 @@ Public Class JobTests
         LoadData()
         Assert.Equal({"s2", "f2", "t2"}, {SpServer, FromAdress, ToAdress})
         Assert.Equal({5, 9, 1}, {SetA, SetB, SetC})
+
+        ' A settings folder that cannot be made, as a file stands in its place: the failure is shown.
+        SetDir = Path.Combine(SetDir, "Set.dat")
+        OnUiThread(Sub() Assert.Equal("CoreZero", MessageShown(AddressOf SaveData)))
     End Sub
 
     <Fact>
