@@ -94,7 +94,7 @@ Module Main
             Smt.Host = SpServer
             Smt.Send(FromAdress, ToAdress, "CoreZero", Data)
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "CoreZero")
         End Try
 
     End Sub

@@ -42,6 +42,15 @@ Public Class JobTests
         Assert.Equal(1, Mails.Count)
         Assert.Equal("CoreZero", Mails(0)(0))
         Assert.EndsWith("Cpuが休止しました。", Mails(0)(1))
+
+        ' A mail that cannot be sent is reported before watching turns off.
+        ToAdress = "b"
+        OnUiThread(
+            Sub()
+                Using fm = Watching()
+                    Assert.Equal("CoreZero", MessageShown(Sub() PumpUntil(Function() fm.設定ToolStripMenuItem.Enabled, 10)))
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
