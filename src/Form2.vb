@@ -228,6 +228,9 @@ Public Class Form2
             Timer1.Enabled = True
             アイドリング監視ToolStripMenuItem.Text = "アイドリング監視"
             設定ToolStripMenuItem.Enabled = True
+            ' The thread waiting for the program stops too, as when watching is turned off from the
+            ' menu, so a later watch does not act twice when the program ends.
+            If Trs IsNot Nothing Then Trs.Abort()
         Catch ex As Exception
 
         End Try
