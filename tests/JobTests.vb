@@ -232,32 +232,34 @@ Public Class JobTests
 
     ' Answers the dialog that the 設定 item opens; returns once it has closed.
     Private Shared Sub UseSettings(ByVal fm As Form2, ByVal answer As Action(Of Form1))
-        Dim tm As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler tm.Tick, Sub()
-                                Dim dlg = Application.OpenForms.OfType(Of Form1).FirstOrDefault()
-                                If dlg IsNot Nothing AndAlso dlg.Visible Then
-                                    tm.Stop()
-                                    answer(dlg)
-                                End If
-                            End Sub
-        tm.Start()
-        fm.設定ToolStripMenuItem.PerformClick()
-        tm.Dispose()
+        Answering(Function(f) TypeOf f Is Form1, Sub(f) answer(f), AddressOf fm.設定ToolStripMenuItem.PerformClick)
     End Sub
 
     ' Runs steps, closing the message box that they show; returns its title, or Nothing if none showed.
     Private Shared Function MessageShown(ByVal steps As Action) As String
         Dim title As String = Nothing
+        Answering(Function(f) f.GetType().Name = "MessageBoxForm",
+                  Sub(box)
+                      title = box.Text
+                      box.Close()
+                  End Sub, steps)
+        Return title
+    End Function
+
+    ' Runs steps, handing the first visible open form that fits to answer while they run.
+    Private Shared Sub Answering(ByVal fits As Func(Of Form, Boolean), ByVal answer As Action(Of Form), ByVal steps As Action)
         Using tm As New Windows.Forms.Timer With {.Interval = 100}
             AddHandler tm.Tick, Sub()
-                                    Dim box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-                                    If box IsNot Nothing Then title = box.Text : box.Close()
+                                    Dim open = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso fits(f))
+                                    If open IsNot Nothing Then
+                                        tm.Stop()
+                                        answer(open)
+                                    End If
                                 End Sub
             tm.Start()
             steps()
         End Using
-        Return title
-    End Function
+    End Sub
 
     ' A thread of its own for each test's forms, as Main has; a form that never closes fails.
     Private Shared Sub OnUiThread(ByVal steps As Action)
