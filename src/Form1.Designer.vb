@@ -27,8 +27,8 @@ Partial Class Form1
         Me.SpServerTextBox = New System.Windows.Forms.TextBox
         Me.FromAdressTextBox = New System.Windows.Forms.TextBox
         Me.ToAdressTextBox = New System.Windows.Forms.TextBox
-        Me.SetATextBox = New System.Windows.Forms.TextBox
-        Me.SetBTextBox = New System.Windows.Forms.TextBox
+        Me.CpuLimitTextBox = New System.Windows.Forms.TextBox
+        Me.IdleSecondsTextBox = New System.Windows.Forms.TextBox
         Me.MailRadioButton = New System.Windows.Forms.RadioButton
         Me.PowerOffRadioButton = New System.Windows.Forms.RadioButton
         Me.OK_Button = New System.Windows.Forms.Button
@@ -88,17 +88,17 @@ Partial Class Form1
         Me.ToAdressTextBox.Name = "ToAdressTextBox"
         Me.ToAdressTextBox.Size = New System.Drawing.Size(170, 19)
         '
-        'SetATextBox
+        'CpuLimitTextBox
         '
-        Me.SetATextBox.Location = New System.Drawing.Point(110, 93)
-        Me.SetATextBox.Name = "SetATextBox"
-        Me.SetATextBox.Size = New System.Drawing.Size(50, 19)
+        Me.CpuLimitTextBox.Location = New System.Drawing.Point(110, 93)
+        Me.CpuLimitTextBox.Name = "CpuLimitTextBox"
+        Me.CpuLimitTextBox.Size = New System.Drawing.Size(50, 19)
         '
-        'SetBTextBox
+        'IdleSecondsTextBox
         '
-        Me.SetBTextBox.Location = New System.Drawing.Point(110, 120)
-        Me.SetBTextBox.Name = "SetBTextBox"
-        Me.SetBTextBox.Size = New System.Drawing.Size(50, 19)
+        Me.IdleSecondsTextBox.Location = New System.Drawing.Point(110, 120)
+        Me.IdleSecondsTextBox.Name = "IdleSecondsTextBox"
+        Me.IdleSecondsTextBox.Size = New System.Drawing.Size(50, 19)
         '
         'MailRadioButton
         '
@@ -136,7 +136,7 @@ Partial Class Form1
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.Cancel_Button
         Me.ClientSize = New System.Drawing.Size(292, 213)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label1, Me.Label2, Me.Label3, Me.Label4, Me.Label5, Me.SpServerTextBox, Me.FromAdressTextBox, Me.ToAdressTextBox, Me.SetATextBox, Me.SetBTextBox, Me.MailRadioButton, Me.PowerOffRadioButton, Me.OK_Button, Me.Cancel_Button})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label1, Me.Label2, Me.Label3, Me.Label4, Me.Label5, Me.SpServerTextBox, Me.FromAdressTextBox, Me.ToAdressTextBox, Me.CpuLimitTextBox, Me.IdleSecondsTextBox, Me.MailRadioButton, Me.PowerOffRadioButton, Me.OK_Button, Me.Cancel_Button})
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
@@ -155,8 +155,8 @@ Partial Class Form1
     Friend WithEvents SpServerTextBox As System.Windows.Forms.TextBox
     Friend WithEvents FromAdressTextBox As System.Windows.Forms.TextBox
     Friend WithEvents ToAdressTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents SetATextBox As System.Windows.Forms.TextBox
-    Friend WithEvents SetBTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents CpuLimitTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents IdleSecondsTextBox As System.Windows.Forms.TextBox
     Friend WithEvents MailRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents PowerOffRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents OK_Button As System.Windows.Forms.Button

@@ -4,10 +4,10 @@ Public Class Form1
         SpServerTextBox.Text = SpServer
         FromAdressTextBox.Text = FromAdress
         ToAdressTextBox.Text = ToAdress
-        SetATextBox.Text = SetA.ToString
-        SetBTextBox.Text = SetB.ToString
-        MailRadioButton.Checked = (SetC = 0)
-        PowerOffRadioButton.Checked = (SetC = 1)
+        CpuLimitTextBox.Text = CpuLimit.ToString
+        IdleSecondsTextBox.Text = IdleSeconds.ToString
+        MailRadioButton.Checked = (IdleAction = 0)
+        PowerOffRadioButton.Checked = (IdleAction = 1)
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
@@ -15,9 +15,9 @@ Public Class Form1
         FromAdress = FromAdressTextBox.Text
         ToAdress = ToAdressTextBox.Text
         ' Val turns non-numeric text into 0, which Form2 then raises to the minimum.
-        SetA = Val(SetATextBox.Text)
-        SetB = Val(SetBTextBox.Text)
-        SetC = If(PowerOffRadioButton.Checked, 1, 0)
+        CpuLimit = Val(CpuLimitTextBox.Text)
+        IdleSeconds = Val(IdleSecondsTextBox.Text)
+        IdleAction = If(PowerOffRadioButton.Checked, 1, 0)
         SaveData()
         Me.Close()
     End Sub

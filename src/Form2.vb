@@ -89,8 +89,8 @@ Public Class Form2
                 .Enabled = True
             End With
             With Timer2
-                ' SetB is in seconds. SetB = 3 gives 3000 ms.
-                .Interval = SetB * 1000
+                ' IdleSeconds = 3 gives 3000 ms.
+                .Interval = IdleSeconds * 1000
                 .Enabled = False
             End With
         Catch ex As Exception
@@ -144,13 +144,13 @@ Public Class Form2
             Dim Fm As New Form1
             NotifyIcon1.Visible = False
             Fm.ShowDialog()
-            ' These are the same limits Main applies after loading: SetA at least 1, SetB at least
-            ' 3 seconds, and SetC either 0 (mail) or 1 (power off).
-            If SetA < 1 Then SetA = 1
-            If SetB < 3 Then SetB = 3
-            If SetC <> 0 And SetC <> 1 Then SetC = 0
+            ' These are the same limits Main applies after loading: CpuLimit at least 1, IdleSeconds
+            ' at least 3, and IdleAction either 0 (mail) or 1 (power off).
+            If CpuLimit < 1 Then CpuLimit = 1
+            If IdleSeconds < 3 Then IdleSeconds = 3
+            If IdleAction <> 0 And IdleAction <> 1 Then IdleAction = 0
             With Timer2
-                .Interval = SetB * 1000
+                .Interval = IdleSeconds * 1000
             End With
             NotifyIcon1.Visible = True
         End If
@@ -162,7 +162,7 @@ Public Class Form2
             ' Lfg is checked after the wait, so a program that ends while monitoring is off
             ' triggers nothing.
             If Lfg Then
-                Select Case SetC
+                Select Case IdleAction
                     Case 0
                         SendMail(Now & vbCrLf & NowP & "が終了しました。")
                     Case 1
@@ -185,17 +185,17 @@ Public Class Form2
             ' Converting to Integer rounds the value.
             Dim Prct As Integer = Prcs.NextValue()
             If Lfg Then
-                If Prct <= SetA Then
-                    ' TmFlg makes Timer2 start only once per low-load stretch. With SetA = 5 and
-                    ' SetB = 30, the load must stay at or below 5 % for 30 seconds in a row before
-                    ' Timer2 fires.
+                If Prct <= CpuLimit Then
+                    ' TmFlg makes Timer2 start only once per low-load stretch. With CpuLimit = 5
+                    ' and IdleSeconds = 30, the load must stay at or below 5 % for 30 seconds in a
+                    ' row before Timer2 fires.
                     If TmFlg = False Then
                         Timer2.Enabled = True
                         TmFlg = True
                     End If
                 Else
                     TmFlg = False
-                    ' Any reading above SetA stops Timer2, so the next low reading starts a full
+                    ' Any reading above CpuLimit stops Timer2, so the next low reading starts a full
                     ' new countdown.
                     Timer2.Enabled = False
                 End If
@@ -215,7 +215,7 @@ Public Class Form2
         Try
             ' Timer2 is stopped first so the mail or power-off happens only once per countdown.
             Timer2.Enabled = False
-            Select Case SetC
+            Select Case IdleAction
                 Case 0
                     SendMail(Now & vbCrLf & NowP & "が休止しました。")
                 Case 1

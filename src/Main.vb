@@ -13,18 +13,18 @@ Module Main
     Public SpServer As String
     Public FromAdress As String
     Public ToAdress As String
-    Public SetA As Integer
-    Public SetB As Integer
-    Public SetC As Integer
+    Public CpuLimit As Integer
+    Public IdleSeconds As Integer
+    Public IdleAction As Integer
     Public NowP As String
 
 
     <STAThread()> _
     Sub Main(ByVal cmd() As String)
         LoadData()
-        If SetA < 1 Then SetA = 1
-        If SetB < 3 Then SetB = 3
-        If SetC <> 0 And SetC <> 1 Then SetC = 0
+        If CpuLimit < 1 Then CpuLimit = 1
+        If IdleSeconds < 3 Then IdleSeconds = 3
+        If IdleAction <> 0 And IdleAction <> 1 Then IdleAction = 0
         ' Only the first argument is used, as the program to start and watch.
         If cmd.Length <> 0 Then PrName = cmd(0)
         Dim Fm As New Form2
@@ -56,9 +56,9 @@ Module Main
                 FromAdress = lineArray(1)
                 ToAdress = lineArray(2)
                 ' Val turns non-numeric text into 0, which Main then raises to the minimum.
-                SetA = Val(lineArray(3))
-                SetB = Val(lineArray(4))
-                SetC = Val(lineArray(5))
+                CpuLimit = Val(lineArray(3))
+                IdleSeconds = Val(lineArray(4))
+                IdleAction = Val(lineArray(5))
             End If
         Catch ex As Exception
 
@@ -75,7 +75,7 @@ Module Main
             ' The field order must match LoadData. A tab inside a value would shift every field
             ' after it.
             Dim ts As String = SpServer & vbTab & FromAdress & vbTab & ToAdress & vbTab &
-            SetA.ToString & vbTab & SetB.ToString & vbTab & SetC.ToString
+            CpuLimit.ToString & vbTab & IdleSeconds.ToString & vbTab & IdleAction.ToString
             Dim bs As Byte() = Enc.GetBytes(ts)
             For i As Integer = 0 To bs.Length - 1
                 bs(i) = bs(i) Xor &HFF

@@ -20,9 +20,9 @@ Public Class JobTests
         SpServer = "localhost"
         FromAdress = "a@localhost"
         ToAdress = "b@localhost"
-        SetA = 100
-        SetB = 3
-        SetC = 0
+        CpuLimit = 100
+        IdleSeconds = 3
+        IdleAction = 0
     End Sub
 
     <Fact>
@@ -55,7 +55,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub LoadAboveThresholdSendsNoMail()
-        SetA = 1
+        CpuLimit = 1
         Dim busy = True
         For i = 1 To Environment.ProcessorCount
             Dim t As New Thread(
@@ -127,7 +127,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub PowerOffCallsExitWindowsEx()
-        SetC = 1
+        IdleAction = 1
         Dim record = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Environment.SetEnvironmentVariable("USER32_STUB_LOG", record)
         OnUiThread(
@@ -145,16 +145,16 @@ Public Class JobTests
     Public Sub SettingsFileRoundTripAndShortFile()
         SpServer = "smtp.localhost"
         FromAdress = "監視係@localhost"
-        SetA = 7
-        SetB = 9
-        SetC = 1
+        CpuLimit = 7
+        IdleSeconds = 9
+        IdleAction = 1
         SaveData()
-        SpServer = "" : FromAdress = "" : ToAdress = "" : SetA = 0 : SetB = 0 : SetC = 0
+        SpServer = "" : FromAdress = "" : ToAdress = "" : CpuLimit = 0 : IdleSeconds = 0 : IdleAction = 0
         LoadData()
         Assert.Equal({"smtp.localhost", "監視係@localhost", "b@localhost"}, {SpServer, FromAdress, ToAdress})
-        Assert.Equal({7, 9, 1}, {SetA, SetB, SetC})
+        Assert.Equal({7, 9, 1}, {CpuLimit, IdleSeconds, IdleAction})
 
-        ' Four fields only: SetB and SetC keep the values read before.
+        ' Four fields only: IdleSeconds and IdleAction keep the values read before.
         Dim bs = Enc.GetBytes("s2" & vbTab & "f2" & vbTab & "t2" & vbTab & "5")
         For i = 0 To bs.Length - 1
             bs(i) = bs(i) Xor &HFF
@@ -162,7 +162,7 @@ Public Class JobTests
         File.WriteAllBytes(Path.Combine(SetDir, "Set.dat"), bs)
         LoadData()
         Assert.Equal({"s2", "f2", "t2"}, {SpServer, FromAdress, ToAdress})
-        Assert.Equal({5, 9, 1}, {SetA, SetB, SetC})
+        Assert.Equal({5, 9, 1}, {CpuLimit, IdleSeconds, IdleAction})
 
         ' A settings folder that cannot be made, as a file stands in its place: the failure is shown.
         SetDir = Path.Combine(SetDir, "Set.dat")
@@ -179,33 +179,33 @@ Public Class JobTests
                                         dlg.SpServerTextBox.Text = "mail.localhost"
                                         dlg.FromAdressTextBox.Text = "x@localhost"
                                         dlg.ToAdressTextBox.Text = "y@localhost"
-                                        dlg.SetATextBox.Text = "20"
-                                        dlg.SetBTextBox.Text = "5"
+                                        dlg.CpuLimitTextBox.Text = "20"
+                                        dlg.IdleSecondsTextBox.Text = "5"
                                         dlg.PowerOffRadioButton.Checked = True
                                         dlg.OK_Button.PerformClick()
                                     End Sub)
                     Assert.Equal(5000, fm.Timer2.Interval)
-                    Dim entered = {SpServer, FromAdress, ToAdress, SetA, SetB, SetC}
+                    Dim entered = {SpServer, FromAdress, ToAdress, CpuLimit, IdleSeconds, IdleAction}
                     Assert.Equal({"mail.localhost", "x@localhost", "y@localhost", 20, 5, 1}, entered)
-                    SpServer = "" : SetA = 0 : SetC = 0
+                    SpServer = "" : CpuLimit = 0 : IdleAction = 0
                     LoadData()
-                    Assert.Equal(entered, {SpServer, FromAdress, ToAdress, SetA, SetB, SetC})
+                    Assert.Equal(entered, {SpServer, FromAdress, ToAdress, CpuLimit, IdleSeconds, IdleAction})
 
                     UseSettings(fm, Sub(dlg)
-                                        dlg.SetATextBox.Text = ""
+                                        dlg.CpuLimitTextBox.Text = ""
                                         dlg.OK_Button.PerformClick()
                                     End Sub)
-                    Assert.Equal(1, SetA)
+                    Assert.Equal(1, CpuLimit)
 
                     UseSettings(fm, Sub(dlg)
                                         dlg.SpServerTextBox.Text = "other.localhost"
-                                        dlg.SetBTextBox.Text = "60"
+                                        dlg.IdleSecondsTextBox.Text = "60"
                                         dlg.MailRadioButton.Checked = True
                                         dlg.Cancel_Button.PerformClick()
                                     End Sub)
-                    Assert.Equal({"mail.localhost", 1, 5, 1}, {SpServer, SetA, SetB, SetC})
+                    Assert.Equal({"mail.localhost", 1, 5, 1}, {SpServer, CpuLimit, IdleSeconds, IdleAction})
                     LoadData()
-                    Assert.Equal({"mail.localhost", 5, 1}, {SpServer, SetB, SetC})
+                    Assert.Equal({"mail.localhost", 5, 1}, {SpServer, IdleSeconds, IdleAction})
                 End Using
             End Sub)
     End Sub
