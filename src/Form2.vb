@@ -8,8 +8,8 @@ Public Class Form2
     Private IcA = New System.Drawing.Icon(MyAssembly.GetManifestResourceStream("CoreZero.Icon1.ico"))
     Private IcB = New System.Drawing.Icon(MyAssembly.GetManifestResourceStream("CoreZero.Icon2.ico"))
     Private Prs As System.Diagnostics.Process
-    Private Lfg As Boolean
-    Private Prcs As New System.Diagnostics.PerformanceCounter()
+    Private Monitoring As Boolean
+    Private CpuCounter As New System.Diagnostics.PerformanceCounter()
     Private Trs As System.Threading.Thread
     Private TmFlg As Boolean
 
@@ -63,7 +63,7 @@ Public Class Form2
                 'CPUの使用率
                 NowP = "Cpu"
                 NotifyIcon1.Text = "CPU総使用率監視中"
-                With Prcs
+                With CpuCounter
                     .CategoryName = "Processor"
                     .CounterName = "% Processor Time"
                     .InstanceName = "_Total"
@@ -77,7 +77,7 @@ Public Class Form2
                 NotifyIcon1.Text = NowP & " 監視中"
 
                 'カテゴリ名を指定
-                With Prcs
+                With CpuCounter
                     .CategoryName = "Process"
                     .CounterName = "% Processor Time"
                     .InstanceName = NowP
@@ -103,10 +103,10 @@ Public Class Form2
 
     Private Sub アイドリング監視ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles アイドリング監視ToolStripMenuItem.Click
         Try
-            If Lfg = False Then
+            If Monitoring = False Then
                 アイドリング監視ToolStripMenuItem.Text = "監視を中止する"
                 設定ToolStripMenuItem.Enabled = False
-                Lfg = True
+                Monitoring = True
                 TmFlg = False
                 NotifyIcon1.Icon = IcB
                 ' Only process mode has a program to wait for. Total-CPU mode relies on the timers
@@ -123,7 +123,7 @@ Public Class Form2
                 設定ToolStripMenuItem.Enabled = True
                 NotifyIcon1.Icon = IcA
                 Timer2.Enabled = False
-                Lfg = False
+                Monitoring = False
                 TmFlg = False
                 Trs.Abort()
             End If
@@ -140,7 +140,7 @@ Public Class Form2
     End Sub
 
     Private Sub 設定ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 設定ToolStripMenuItem.Click
-        If Not Lfg Then
+        If Not Monitoring Then
             Dim Fm As New Form1
             NotifyIcon1.Visible = False
             Fm.ShowDialog()
@@ -159,9 +159,9 @@ Public Class Form2
     Private Sub EndEx()
         Try
             Prs.WaitForExit()
-            ' Lfg is checked after the wait, so a program that ends while monitoring is off
-            ' triggers nothing.
-            If Lfg Then
+            ' Monitoring is checked after the wait, so a program that ends while monitoring is
+            ' off triggers nothing.
+            If Monitoring Then
                 Select Case IdleAction
                     Case 0
                         SendMail(Now & vbCrLf & NowP & "が終了しました。")
@@ -183,8 +183,8 @@ Public Class Form2
             ' The first NextValue on a rate counter returns 0, so the first tick always reads 0 %.
             ' For the Process category the value is summed over all cores and can go above 100.
             ' Converting to Integer rounds the value.
-            Dim Prct As Integer = Prcs.NextValue()
-            If Lfg Then
+            Dim Prct As Integer = CpuCounter.NextValue()
+            If Monitoring Then
                 If Prct <= CpuLimit Then
                     ' TmFlg makes Timer2 start only once per low-load stretch. With CpuLimit = 5
                     ' and IdleSeconds = 30, the load must stay at or below 5 % for 30 seconds in a
@@ -224,7 +224,7 @@ Public Class Form2
             NotifyIcon1.Icon = IcA
             ' After the action, monitoring is off again. Timer1 keeps running only to refresh the
             ' icon and tooltip.
-            Lfg = False
+            Monitoring = False
             Timer1.Enabled = True
             アイドリング監視ToolStripMenuItem.Text = "アイドリング監視"
             設定ToolStripMenuItem.Enabled = True
