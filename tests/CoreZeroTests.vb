@@ -1,6 +1,6 @@
 ' Each test runs Form2 as Main does, with SetDir in a temp folder and the mail going to an SMTP
 ' listener on localhost (its port is in app.config).
-Public Class JobTests
+Public Class CoreZeroTests
     Private Shared ReadOnly Listener As New TcpListener(Net.IPAddress.Loopback, 2525)
     ' Each mail as {subject, body}.
     Private Shared ReadOnly Mails As New List(Of String())
